@@ -16,8 +16,7 @@ Public Class IISInterface
     End Sub
     Private Function GetIISObject(ByVal strFullObjectPath As String) As Object
         Try
-            Dim objWebSvc As Object = GetObject(strFullObjectPath)
-            Return objWebSvc
+            Return GetObject(strFullObjectPath)
         Catch ex As Exception
             Err.Raise(9999, "GetIISObject", "Error opening: " & strFullObjectPath & ". " & ex.Message)
         End Try
