@@ -79,9 +79,4 @@ Public Class IISInterface
             Err.Raise(9999, "FindServerNum", "More than one Active servers with the requested port were found. Port=" & strPort & ". ")
         End If
     End Function
-
-    Public Sub New()
-        MyBase.New()
-
-    End Sub
 End Class
